@@ -63,6 +63,7 @@ Public Class frmMain
             _Downloader.DownloadFileWithProgress(txtURL & "archive/update" & client & ".rar", txtDownloadTo.TrimEnd(ControlChars.NullChar) & GetFileNameFromURL(txtURL & "update" & client & ".rar"))
         Catch ex As Exception
             MessageBox.Show("An Error has Occured, Please try again later." & vbCrLf & "Code: 3 - " & cliVer - 1, "ERROR")
+            ini.Load(System.Windows.Forms.Application.StartupPath & "/system.ini", False)
             ini.SetKeyValue("SYSTEM", "version", cliVer - 1)
             ini.Save(System.Windows.Forms.Application.StartupPath & "/system.ini")
             Me.Dispose()
