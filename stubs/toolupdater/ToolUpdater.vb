@@ -1,6 +1,5 @@
 ' Stand-in for the updater's own updater: puts newupdater.exe over updater.exe and each theme\newNAME.png
 ' over theme\NAME.png, then starts the updater again.
-Imports System.IO
 
 Module ToolUpdater
 
