@@ -43,8 +43,9 @@ Public Class frmMain
                     If fileDetails.Extension = ".exe" Then
                         System.Diagnostics.Process.Start(System.Windows.Forms.Application.StartupPath & "\..\" & launch)
                     ElseIf fileDetails.Extension = ".jar" Then
-                        Dim startinfo As New ProcessStartInfo("C:\Windows\System32\java.exe")
+                        Dim startinfo As New ProcessStartInfo("java")
                         startinfo.Arguments = "-jar " & launch
+                        startinfo.WorkingDirectory = System.Windows.Forms.Application.StartupPath & "/../"
                         startinfo.CreateNoWindow = True
                         startinfo.UseShellExecute = False
                         System.Diagnostics.Process.Start(startinfo)
@@ -236,8 +237,8 @@ Public Class frmMain
 
     Private Sub wbrowser_Navigated(sender As Object, e As System.Windows.Forms.WebBrowserNavigatedEventArgs) Handles wbrowser.Navigated
         Dim neword As String = sender.url.ToString
-        If newsURL <> neword Then
-            If neword <> "about:blank" Then
+        If Not sender.url.Equals(newsURL) Then
+            If sender.url.Scheme = Uri.UriSchemeHttp Or sender.url.Scheme = Uri.UriSchemeHttps Then
                 System.Diagnostics.Process.Start(neword)
             End If
         End If

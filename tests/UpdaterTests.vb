@@ -34,7 +34,7 @@ Public Class UpdaterTests
     End Function
 
     Private Function Start(ByVal file As String, ByVal args As String, ByVal folder As String) As Process
-        Dim info As New ProcessStartInfo(file, args) With {.UseShellExecute = False, .WorkingDirectory = folder, .RedirectStandardOutput = True}
+        Dim info As New ProcessStartInfo(file, args) With {.UseShellExecute = False, .WorkingDirectory = folder, .RedirectStandardOutput = True, .RedirectStandardError = (file = "mono")}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         Dim p As Process = Process.Start(info)
         started.Add(p)
@@ -132,6 +132,13 @@ Public Class UpdaterTests
         Assert.True(updater.WaitForExit(30000))
         Wait(Function() File.Exists(gameLog), "game.log")
         AssertSystemIni(4)
+        ' a .jar goes to java in the game's folder; java that finds this one calls it corrupt
+        File.WriteAllText(Path.Combine(gameDir, "game.jar"), "not a jar")
+        updater = StartUpdater(4, launch:="game.jar")
+        WaitWindow("^up to date$")
+        ClickPlay()
+        Assert.True(updater.WaitForExit(30000))
+        Assert.Contains("Invalid or corrupt jarfile game.jar", updater.StandardError.ReadToEnd())
     End Sub
 
     <Fact>
