@@ -44,7 +44,7 @@ Public Class frmMain
                         System.Diagnostics.Process.Start(System.Windows.Forms.Application.StartupPath & "\..\" & launch)
                     ElseIf fileDetails.Extension = ".jar" Then
                         Dim startinfo As New ProcessStartInfo("java")
-                        startinfo.Arguments = "-jar " & launch
+                        startinfo.Arguments = "-jar """ & launch & """"
                         startinfo.WorkingDirectory = System.Windows.Forms.Application.StartupPath & "/../"
                         startinfo.CreateNoWindow = True
                         startinfo.UseShellExecute = False

@@ -132,13 +132,13 @@ Public Class UpdaterTests
         Assert.True(updater.WaitForExit(30000))
         Wait(Function() File.Exists(gameLog), "game.log")
         AssertSystemIni(4)
-        ' a .jar goes to java in the game's folder; java that finds this one calls it corrupt
-        File.WriteAllText(Path.Combine(gameDir, "game.jar"), "not a jar")
-        updater = StartUpdater(4, launch:="game.jar")
+        ' a .jar, a space in its name, goes to java in the game's folder; java that finds this one calls it corrupt
+        File.WriteAllText(Path.Combine(gameDir, "my game.jar"), "not a jar")
+        updater = StartUpdater(4, launch:="my game.jar")
         WaitWindow("^up to date$")
         ClickPlay()
         Assert.True(updater.WaitForExit(30000))
-        Assert.Contains("Invalid or corrupt jarfile game.jar", updater.StandardError.ReadToEnd())
+        Assert.Contains("Invalid or corrupt jarfile my game.jar", updater.StandardError.ReadToEnd())
     End Sub
 
     <Fact>
