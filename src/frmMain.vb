@@ -97,13 +97,13 @@ Public Class frmMain
     Dim d As RARNET.Decompressor
 
     Private Sub _Downloader_AmountDownloadedChanged(ByVal iNewProgress As Long) Handles _Downloader.AmountDownloadedChanged
-        Dim luped As Decimal = (CInt(iNewProgress) / totalfilesize) * 100
-        Dim downloadedup As Decimal = 100 / patchvalue
-        Dim decup As Decimal = luped / downloadedup
-        Dim overallper As Decimal = (updatedwnload * patchvalue) + decup
-        picOverallBar.Width = (5.91 * overallper)
+        Dim patchPercent As Decimal = (CInt(iNewProgress) / totalfilesize) * 100
+        Dim patchShareDivisor As Decimal = 100 / patchvalue
+        Dim patchShare As Decimal = patchPercent / patchShareDivisor
+        Dim overallPercent As Decimal = (updatedwnload * patchvalue) + patchShare
+        picOverallBar.Width = (5.91 * overallPercent)
         picPatchBar.Width = (iNewProgress / totalfilesize) * 591
-        lblTotal.Text = luped.ToString("N0") & "%"
+        lblTotal.Text = patchPercent.ToString("N0") & "%"
         lblOverall.Text = ((picOverallBar.Width / 591) * 100).ToString("N0") & "%"
         System.Windows.Forms.Application.DoEvents()
     End Sub
