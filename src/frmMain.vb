@@ -97,7 +97,7 @@ Public Class frmMain
     Dim d As RARNET.Decompressor
 
     Private Sub _Downloader_AmountDownloadedChanged(ByVal iNewProgress As Long) Handles _Downloader.AmountDownloadedChanged
-        Dim patchPercent As Decimal = (CInt(iNewProgress) / totalfilesize) * 100
+        Dim patchPercent As Decimal = (iNewProgress / totalfilesize) * 100
         Dim patchShareDivisor As Decimal = 100 / patchvalue
         Dim patchShare As Decimal = patchPercent / patchShareDivisor
         Dim overallPercent As Decimal = (updatedwnload * patchvalue) + patchShare
@@ -124,7 +124,7 @@ Public Class frmMain
             fileDetails = My.Computer.FileSystem.GetFileInfo(System.Windows.Forms.Application.StartupPath & "\..\" & launch)
             txtURL = ini.GetKeyValue("SYSTEM", "updateURL")
             newsURL = ini.GetKeyValue("SYSTEM", "newsURL")
-            Me.Text = ini.GetKeyValue("SYSTEM", "name") & " - Telmevan Updater v" & Me.ProductVersion.ToString()
+            Me.Text = ini.GetKeyValue("SYSTEM", "name") & " - Telmevan Updater v" & Me.ProductVersion
             ini.Load(System.Windows.Forms.Application.StartupPath & "/theme/theme.ini", False)
             txtRed = ini.GetKeyValue("THEME", "textRed")
             txtGreen = ini.GetKeyValue("THEME", "textGreen")
