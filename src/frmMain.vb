@@ -102,9 +102,9 @@ Public Class frmMain
         Dim patchShare As Decimal = patchPercent / patchShareDivisor
         Dim overallPercent As Decimal = (updatedwnload * patchvalue) + patchShare
         picOverallBar.Width = (5.91 * overallPercent)
-        picPatchBar.Width = (iNewProgress / totalfilesize) * 591
+        picPatchBar.Width = (iNewProgress / totalfilesize) * fileprogmax
         lblTotal.Text = patchPercent.ToString("N0") & "%"
-        lblOverall.Text = ((picOverallBar.Width / 591) * 100).ToString("N0") & "%"
+        lblOverall.Text = ((picOverallBar.Width / totalprogmax) * 100).ToString("N0") & "%"
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
