@@ -236,10 +236,9 @@ Public Class frmMain
     End Sub
 
     Private Sub wbrowser_Navigated(sender As Object, e As System.Windows.Forms.WebBrowserNavigatedEventArgs) Handles wbrowser.Navigated
-        Dim neword As String = sender.url.ToString
         If Not sender.url.Equals(newsURL) Then
             If sender.url.Scheme = Uri.UriSchemeHttp Or sender.url.Scheme = Uri.UriSchemeHttps Then
-                System.Diagnostics.Process.Start(neword)
+                System.Diagnostics.Process.Start(sender.url.ToString)
             End If
         End If
         wbrowser.GoBack()
